@@ -719,7 +719,7 @@ Public Class NumElementsViewModel
     Private Function OnCanResetNumber(param As Object) As Boolean
         If IsNumbering Then
             If SelectedNumberableItems?.Count > 0 Then
-                For Each item In SelectedNumberableItems
+                For Each item As NumberableElement In SelectedNumberableItems
                     If item.NumberInt Is Nothing Then Return False
                 Next
                 Return True

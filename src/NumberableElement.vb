@@ -1,5 +1,5 @@
 Imports System.ComponentModel
-Imports TORTERIO.TORTERIO2DEngine.TORTERIOGraphObjects
+Imports ISH.ISH2DEngine.ISHGraphObjects
 
 ''' <summary>
 ''' Element das nummeriert werden soll
