@@ -1,14 +1,11 @@
 #!/usr/bin/env bash
-# Builds the plug-in, its host stand-in and the tests, then runs the tests under Mono with Xvfb.
+# Builds the plug-in, its host stand-in, the example host and the tests, then runs the tests under Mono with Xvfb.
 # Installs Mono and Xvfb from Debian's packages where they are missing.
 set -euo pipefail
 cd "$(dirname "$0")"
-if ! command -v mono >/dev/null || ! command -v xvfb-run >/dev/null || [ ! -d /usr/lib/mono/gac/System.Windows.Forms ]; then
-  apt-get update -qq
-  DEBIAN_FRONTEND=noninteractive apt-get install -y -qq --no-install-recommends \
-    mono-runtime mono-devel libmono-system-windows-forms4.0-cil xvfb xauth >/dev/null
-fi
+bash setup.sh
 dotnet build tests/tests.vbproj -nologo -v q
+dotnet build example/example.vbproj -nologo -v q
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 set +e
 xvfb-run -a mono "$runner" tests/bin/Debug/net48/tests.dll -noshadow | tee /tmp/xunit.out

@@ -3,6 +3,7 @@ Imports ISH.ISHCollections
 Imports ISH.ISHGeometrics
 Imports ISH.ISH2DEngine.ISHDocuments
 Imports ISH.XMLStructure
+Imports ISH.ISH2DEngine.ISHGraphObjects
 
 Namespace ISH.ISH2DEngine.ISHGraphObjects
     ''' <summary>
@@ -148,6 +149,26 @@ Namespace ISH.ISH2DEngine.ISHDocuments
         Public Property DropNotifySubscribers As Boolean
         Public Property RotationNullPoint As New ISHPoint
         Public Property Rotation As Double
+
+        ''' <summary>
+        ''' The Move command: moves the objects by dx, dy, then hands them to every handler added
+        ''' with AddEventHandler.
+        ''' </summary>
+        Public Sub Move(objects As ArrayList, dx As Double, dy As Double)
+            For Each obj As ISHGBase In objects
+                obj.X += dx
+                obj.Y += dy
+                If TypeOf obj Is ISHGPolyLine Then
+                    For Each p In CType(obj, ISHGPolyLine).Points
+                        p.X += dx
+                        p.Y += dy
+                    Next
+                End If
+            Next
+            For Each handler In m_CommandHandlers.Values.ToList()
+                handler(Me, New CommandCommitAbortEventArgs(DrawCommands.Move, objects))
+            Next
+        End Sub
 
         Public Sub DeselectObjects()
             SelectedObjects.Clear()

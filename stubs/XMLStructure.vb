@@ -149,6 +149,49 @@ Namespace ISH.XMLStructure.XMLDocument
     Public Class XMLDoc
         Public Shared Property CurrentXMLDoc As XMLDoc
 
+        ''' <summary>
+        ''' Opens a plan file in the stand-in's own XML format:
+        ''' &lt;Plan&gt; with &lt;Room RKVId Name Points="x,y x,y ..."&gt;, &lt;Icon&gt; and &lt;Group&gt;
+        ''' (Name GewerkID Layer Block X Y RKVId), each holding &lt;Field Name Value/&gt; theme fields.
+        ''' </summary>
+        Public Shared Function Open(path As String) As XMLDoc
+            Dim graphDoc As New ISHGDocument()
+            For Each node In XDocument.Load(path).Root.Elements()
+                Dim elem As ISHGBase
+                Select Case node.Name.LocalName
+                    Case "Room"
+                        Dim room As New ISHGPolyLine With {.GewerkID = 49}
+                        For Each pair In node.@Points.Split(" "c)
+                            room.Points.Add(New ISH.ISHGeometrics.ISHPoint(Num(pair.Split(","c)(0)), Num(pair.Split(","c)(1))))
+                        Next
+                        room.X = room.Points(0).X
+                        room.Y = room.Points(0).Y
+                        elem = room
+                    Case "Icon"
+                        elem = New ISHGIcon()
+                    Case Else
+                        elem = New ISHGGroupInstance()
+                End Select
+                If node.@GewerkID IsNot Nothing Then elem.GewerkID = CInt(node.@GewerkID)
+                If node.@X IsNot Nothing Then elem.X = Num(node.@X)
+                If node.@Y IsNot Nothing Then elem.Y = Num(node.@Y)
+                elem.Name = If(node.@Name, "")
+                elem.RKVId = If(node.@RKVId, "")
+                elem.AcadLayer = If(node.@Layer, "")
+                elem.BlockName = If(node.@Block, "")
+                elem.Document = graphDoc
+                For Each field In node.<Field>
+                    CType(elem.AttachedObjects, ISHGraphNode).ThemeFieldValColl(field.@Name) = field.@Value
+                Next
+                graphDoc.GraphObjects.Add(elem)
+            Next
+            Return New XMLDoc(System.IO.Path.GetFullPath(path), graphDoc)
+        End Function
+
+        Private Shared Function Num(text As String) As Double
+            Return Double.Parse(text, Globalization.CultureInfo.InvariantCulture)
+        End Function
+
         Public Sub New(xmlPath As String, graphDoc As ISHGDocument)
             Me.XMLPath = xmlPath
             Me.GraphDoc = graphDoc

@@ -1,3 +1,6 @@
+' The tests share the host's singletons, so they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Builds plans in memory, as the host would hold them.
 ''' </summary>
@@ -35,5 +38,23 @@ Module Plan
 
     Function ThemeFields(e As ISHGBase) As ISHTypeDescriptor
         Return CType(e.AttachedObjects, ISHGraphNode).ThemeFieldValues
+    End Function
+End Module
+
+''' <summary>
+''' Reads what the plug-in published to the host.
+''' </summary>
+Module Published
+    Sub Clear()
+        PlugInManager.Instance.Publications.Clear()
+        PlugInManager.Instance.ElementsDataProviders.Clear()
+    End Sub
+
+    ''' <summary>
+    ''' Name to value of the last record published to the data collector under key, or Nothing.
+    ''' </summary>
+    Function Record(key As String) As Dictionary(Of String, Object)
+        Dim pub = PlugInManager.Instance.Publications.LastOrDefault(Function(p) p.Receiver = "GarlaRen.LROOEDataCollector" AndAlso p.Key = key)
+        Return pub?.Data.ToDictionary(Function(kv) kv.Key, Function(kv) kv.Value.Value)
     End Function
 End Module

@@ -91,7 +91,7 @@ Namespace KMPlanTools
                 ' elements.
                 Dim electricAndCommonElm As ISHGBase() = (From elm As ISHGBase In Doc.GraphDoc.GraphObjects _
                                                         Where (elm.GewerkID = 223 OrElse elm.GewerkID = 1002 OrElse elm.GewerkID = 1004) _
-                                                        AndAlso (elm.GetType().Name Is GetType(ISHGIcon).Name OrElse elm.GetType().Name Is GetType(ISHGGroupInstance).Name) _
+                                                        AndAlso (elm.GetType().Name = GetType(ISHGIcon).Name OrElse elm.GetType().Name = GetType(ISHGGroupInstance).Name) _
                                                         Select elm).ToArray()
 
 
