@@ -102,6 +102,7 @@ Public Class KMToolsMain
     End Sub
 
     Private Sub ContainerFormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs)
+        CloseAllReportWindows()
     End Sub
 
     Private Sub ActiveProjectChanged(ByVal sender As Object, ByVal e As ActiveProjectChangedEventArgs)
@@ -110,6 +111,7 @@ Public Class KMToolsMain
 
     Public Overrides Sub SelectedGraphElementsChanged(ByVal Elements As ISH.ISHCollections.ISHHashArrayList)
         CType(m_NumElements.DataContext, NumElementsViewModel).SelectedGraphElementsChanged(Elements, XMLDocument.XMLDoc.CurrentXMLDoc)
+        UpdateReportWindows()
     End Sub
 
     Private Sub RegisterExternalDelegate()
@@ -160,6 +162,15 @@ Public Class KMToolsMain
     End Sub
 
     Private Sub Reports_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim frm As New ISH.BLL.LROOE.FReports()
+        AddHandler frm.FormClosing, AddressOf ReportFormClosing
+        AddHandler frm.UpdateReportDataSet, AddressOf UpdateReportDataset
+        AddHandler frm.ArrangeWindows, AddressOf ArrangeReportWindows
+        AddHandler frm.MinimizeWindows, AddressOf MinimizeWindows
+        AddHandler frm.RestoreWindows, AddressOf RestoreWindows
+        m_ReportWindows.Add(frm.ID, frm)
+        UpdateReportWindows()
+        frm.Show()
     End Sub
 
     Private Sub ReportFormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs)
@@ -262,6 +273,7 @@ Public Class KMToolsMain
     End Sub
 
     Private Sub cmdHelp_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Help.ShowHelp(Me, hlp.HelpNamespace)
     End Sub
 
     Private Sub cmdBlockSize_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdBlockSize.Click
@@ -334,7 +346,7 @@ Public Class KMToolsMain
         Dim attribs() As String
         Dim groups, rooms As IEnumerable(Of ISHGBase)
         Try
-            If Not CBool(PlugInManager.QueryInformation("IsMarkupActive", "Markup", ProvidedName)) Then
+            If CBool(PlugInManager.QueryInformation("IsMarkupActive", "Markup", ProvidedName)) Then
                 doc = XMLDocument.XMLDoc.CurrentXMLDoc.GraphDoc
                 ' Target names are lower-cased to match the keys checked in destValues.Values.
                 ' GetProperty below is then called with the upper-cased name. The source attribute

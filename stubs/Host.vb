@@ -76,9 +76,43 @@ Namespace ISH.BLL.LROOE
     Public Class FReports
         Inherits Form
 
+        Private WithEvents m_Arrange As New Button With {.Text = "Nebeneinander", .Dock = DockStyle.Top}
+        Private WithEvents m_Minimize As New Button With {.Text = "Alle minimieren", .Dock = DockStyle.Top}
+        Private WithEvents m_Restore As New Button With {.Text = "Alle wiederherstellen", .Dock = DockStyle.Top}
+
+        Public Event UpdateReportDataSet(sender As Object, e As UpdateReportDataSetEventArgs)
+        Public Event ArrangeWindows(sender As Object, e As EventArgs)
+        Public Event MinimizeWindows(sender As Object, e As EventArgs)
+        Public Event RestoreWindows(sender As Object, e As EventArgs)
+
+        Public Sub New()
+            Controls.AddRange({m_Restore, m_Minimize, m_Arrange})
+        End Sub
+
         Public ReadOnly Property ID As Guid = Guid.NewGuid()
         Public Property SelectedObjects As String
         Public Property ObjectList As String()
+
+        ''' <summary>
+        ''' Loads a report's rows; the plug-ins may hand back other rows through UpdatedData.
+        ''' </summary>
+        Public Function LoadReport(reportName As String, data As DataTable) As DataTable
+            Dim e As New UpdateReportDataSetEventArgs With {.ReportName = reportName, .Data = data}
+            RaiseEvent UpdateReportDataSet(Me, e)
+            Return If(e.UpdatedData, data)
+        End Function
+
+        Private Sub m_Arrange_Click(sender As Object, e As EventArgs) Handles m_Arrange.Click
+            RaiseEvent ArrangeWindows(Me, e)
+        End Sub
+
+        Private Sub m_Minimize_Click(sender As Object, e As EventArgs) Handles m_Minimize.Click
+            RaiseEvent MinimizeWindows(Me, e)
+        End Sub
+
+        Private Sub m_Restore_Click(sender As Object, e As EventArgs) Handles m_Restore.Click
+            RaiseEvent RestoreWindows(Me, e)
+        End Sub
     End Class
 End Namespace
 
