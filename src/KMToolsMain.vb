@@ -111,7 +111,7 @@ Public Class KMToolsMain
 
     Public Overrides Sub SelectedGraphElementsChanged(ByVal Elements As ISH.ISHCollections.ISHHashArrayList)
         CType(m_NumElements.DataContext, NumElementsViewModel).SelectedGraphElementsChanged(Elements, XMLDocument.XMLDoc.CurrentXMLDoc)
-        UpdateReportWindows()
+        If m_ReportWindows.Count > 0 Then UpdateReportWindows()
     End Sub
 
     Private Sub RegisterExternalDelegate()

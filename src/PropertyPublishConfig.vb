@@ -88,18 +88,24 @@ Public Class PropertyPublishConfig
     ''' The config beside the plan, or Nothing where there is none.
     ''' </summary>
     Public Shared Function GetConfig(doc As XMLDoc) As PropertyPublishConfig
-        Dim configPath As String = Path.Combine(Path.GetDirectoryName(doc.XMLPath), FileName)
-        If Not File.Exists(configPath) Then Return Nothing
-        Using stream As New FileStream(configPath, FileMode.Open, FileAccess.Read)
+        If Not File.Exists(ConfigPath(doc)) Then Return Nothing
+        Using stream As New FileStream(ConfigPath(doc), FileMode.Open, FileAccess.Read)
             Return New XmlSerializer(GetType(PropertyPublishConfig), "").Deserialize(stream)
         End Using
     End Function
 
     Public Shared Sub SaveConfig(doc As XMLDoc, config As PropertyPublishConfig)
-        Using stream As New FileStream(Path.Combine(Path.GetDirectoryName(doc.XMLPath), FileName), FileMode.Create)
+        Using stream As New FileStream(ConfigPath(doc), FileMode.Create)
             Call New XmlSerializer(GetType(PropertyPublishConfig), "").Serialize(stream, config)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The config file is looked up only in the plan's own folder.
+    ''' </summary>
+    Private Shared Function ConfigPath(doc As XMLDoc) As String
+        Return Path.Combine(Path.GetDirectoryName(doc.XMLPath), FileName)
+    End Function
 End Class
 
 ''' <summary>

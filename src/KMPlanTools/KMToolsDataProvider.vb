@@ -97,16 +97,7 @@ Namespace KMPlanTools
 
                 ' The config is looked up only in the plan's own folder; without it the default
                 ' strategy runs with Config = Nothing.
-                Dim configPath As String = Path.Combine(Path.GetDirectoryName(Doc.XMLPath), "propertypublishconfig.xml")
-                Dim config As PropertyPublishConfig = Nothing
-
-                If File.Exists(configPath) Then
-                    Dim serializer As New XmlSerializer(GetType(PropertyPublishConfig), "")
-
-                    Using XmlStream As New FileStream(configPath, FileMode.Open, FileAccess.Read)
-                        config = serializer.Deserialize(XmlStream)
-                    End Using
-                End If
+                Dim config As PropertyPublishConfig = PropertyPublishConfig.GetConfig(Doc)
 
                 If config IsNot Nothing Then
                     ' ConfigType is matched case-insensitively; any other value leaves
