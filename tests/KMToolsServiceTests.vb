@@ -4,8 +4,8 @@ Public Class KMToolsServiceTests
     ''' <summary>
     ''' Two rooms, a room block and two lights, one of them outside every room.
     ''' </summary>
-    Private Function NewPlan(Optional dir As String = Nothing) As XMLDoc
-        Dim doc = NewDoc(dir)
+    Private Function NewPlan(Optional ownDir As Boolean = False) As XMLDoc
+        Dim doc = NewDoc(ownDir)
         AddRoom(doc, "R1", 0, 0, 10, 10, "RAUM_TUERSCHILD_NUMMER", "101", "RAUM_ID", "R1")
         AddRoom(doc, "R2", 10, 0, 20, 10, "RAUM_TUERSCHILD_NUMMER", "102", "RAUM_ID", "R2", "AV_VERTNR", "UV1")
         Add(Of ISHGGroupInstance)(doc, 1002, "RB1", "E_RB", 5, 5, "RNR", "101", "RB", "Büro", "AVVB", "UV1")
@@ -45,8 +45,7 @@ Public Class KMToolsServiceTests
 
     <Fact>
     Public Sub PlanBesideALayerConfigPublishesThroughTheLayerStrategy()
-        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
-        Dim doc = NewPlan(dir)
+        Dim doc = NewPlan(ownDir:=True)
         Dim config As New PropertyPublishConfig With {.ConfigType = "layer", .SymbSTKNRAtts = {"STKNR"}}
         config.NetzLayer.Add(New NetzLayerConfig With {.Netz = "AV", .Layers = {"E_AV*"}, .RaumBlockVertNrAtt = "AV_VERTNR"})
         PropertyPublishConfig.SaveConfig(doc, config)

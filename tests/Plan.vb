@@ -6,10 +6,11 @@
 ''' </summary>
 Module Plan
     ''' <summary>
-    ''' A new current document whose plan file would stand in dir.
+    ''' A new current document; with ownDir its plan file would stand in a new folder of its own.
     ''' </summary>
-    Function NewDoc(Optional dir As String = Nothing) As XMLDoc
-        Dim doc As New XMLDoc(Path.Combine(If(dir, Path.GetTempPath()), "plan.xml"), New ISHGDocument())
+    Function NewDoc(Optional ownDir As Boolean = False) As XMLDoc
+        Dim dir = If(ownDir, Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName, Path.GetTempPath())
+        Dim doc As New XMLDoc(Path.Combine(dir, "plan.xml"), New ISHGDocument())
         XMLDoc.CurrentXMLDoc = doc
         Return doc
     End Function
@@ -48,6 +49,14 @@ Module Published
     Sub Clear()
         PlugInManager.Instance.Publications.Clear()
         PlugInManager.Instance.ElementsDataProviders.Clear()
+    End Sub
+
+    ''' <summary>
+    ''' Publishes the plan through the elements data provider, as loading it does.
+    ''' </summary>
+    Sub PublishPlan(doc As XMLDoc)
+        Clear()
+        Call New KMPlanTools.KMToolsDataProvider().PublishData(doc)
     End Sub
 
     ''' <summary>

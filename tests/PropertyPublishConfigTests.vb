@@ -1,8 +1,7 @@
 Public Class PropertyPublishConfigTests
     <Fact>
     Public Sub SavedConfigIsReadBackFromBesideThePlan()
-        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
-        Dim doc = NewDoc(dir)
+        Dim doc = NewDoc(ownDir:=True)
         Assert.Null(PropertyPublishConfig.GetConfig(doc))
 
         Dim config As New PropertyPublishConfig With {.ConfigType = "LAYER", .SymbSTKNRAtts = {"STKNR", "STKR"}, .VerteilerBlockNames = {"UV_*"},

@@ -1,9 +1,4 @@
 Public Class DefaultStrategyRulesTests
-    Private Shared Sub Publish(doc As XMLDoc)
-        Published.Clear()
-        Call New KMPlanTools.KMToolsDataProvider().PublishData(doc)
-    End Sub
-
     Private Shared Function Lamp(doc As XMLDoc, name As String, p As String, stkr As String) As ISHGIcon
         Return Add(Of ISHGIcon)(doc, 223, name, "E", 1, 1, "P", p, "STKR", stkr, "ZU_RAUM_ID", "R1")
     End Function
@@ -15,7 +10,7 @@ Public Class DefaultStrategyRulesTests
         Lamp(doc, "L1", "3x58W", "")
         Lamp(doc, "L2", "36w", "")
         Lamp(doc, "L3", "viel", "")
-        Publish(doc)
+        PublishPlan(doc)
         Assert.Equal(174, Record("L1")("KM_PGES"))
         Assert.Equal(36, Record("L2")("KM_PGES"))
         Assert.False(Record("L3").ContainsKey("KM_PGES"))
@@ -29,7 +24,7 @@ Public Class DefaultStrategyRulesTests
         Lamp(doc, "LA", "", "xA.12b")
         Lamp(doc, "LS", "", "xS.3")
         Lamp(doc, "LQ", "", "xQ.3")
-        Publish(doc)
+        PublishPlan(doc)
 
         Assert.Equal("UV1", Record("LA")("KMRB_VERT_JOIN"))
         Assert.Equal("RV1", Record("LA")("KMRB_VERT_RANGIER_JOIN"))
@@ -49,7 +44,7 @@ Public Class DefaultStrategyRulesTests
         Add(Of ISHGGroupInstance)(doc, 1002, "RB1", "E_RB", 5, 5, "RNR", "101", "RB", "Büro")
         Add(Of ISHGGroupInstance)(doc, 1002, "RB2", "E_RB", 6, 5, "RNR", "101", "RB", "Lager")
         Add(Of ISHGGroupInstance)(doc, 1002, "RB9", "E_RB", 7, 5, "RNR", "999", "RB", "Keller")
-        Publish(doc)
+        PublishPlan(doc)
 
         Assert.False(Record("R1").ContainsKey("RB_RNR_DOPPL"))
         Assert.Equal("mehrfache Raumnummer vergeben (101)", Record("R2")("RB_RNR_DOPPL"))
@@ -68,8 +63,7 @@ Public Class LayerStrategyRulesTests
     ''' A room whose AV and SV boards stand in two attributes, and the board blocks of the plan.
     ''' </summary>
     Private Shared Function NewPlan(template As String) As XMLDoc
-        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
-        Dim doc = NewDoc(dir)
+        Dim doc = NewDoc(ownDir:=True)
         Dim config As New PropertyPublishConfig With {.ConfigType = "LAYER", .SymbSTKNRAtts = {"STKNR"}, .VerteilerBlockNames = {"UV_*"},
                                                       .VerteilerabgangTemplate = template, .VerteilerabgangSeparator = "."}
         config.NetzLayer.Add(New NetzLayerConfig With {.Netz = "AV", .Layers = {"E_AV*"}, .RaumBlockVertNrAtt = "AV_VERTNR"})
@@ -83,8 +77,7 @@ Public Class LayerStrategyRulesTests
         Add(Of ISHGIcon)(doc, 223, "AV", "E_AV_Licht", 2, 2, "STKNR", "3.12a", "ZU_RAUM_ID", "R1")
         Add(Of ISHGIcon)(doc, 223, "SV", "E_SV_Licht", 3, 2, "STKNR", "4.1", "ZU_RAUM_ID", "R1")
         Add(Of ISHGIcon)(doc, 223, "SG", "E_AV_Schalter", 4, 2, "STKNR", "(5.1)", "ZU_RAUM_ID", "R1")
-        Published.Clear()
-        Call New KMPlanTools.KMToolsDataProvider().PublishData(doc)
+        PublishPlan(doc)
         Return doc
     End Function
 
