@@ -55,7 +55,7 @@ Public Class DefaultStrategyProvider
         ' Blocks with GewerkID 1002 and a non-empty RNR are grouped by RNR, keeping their order,
         ' so duplicates can be flagged later.
         For Each kvp In (From block As ISHGBase In elements
-                         Select tfv = CType(block.AttachedObjects, ISHGraphNode).ThemeFieldValues, block
+                         Select tfv = CType(block.AttachedObjects, ISHGraphNode)?.ThemeFieldValues, block
                          Where block.GewerkID = 1002 AndAlso
                                tfv IsNot Nothing AndAlso
                                tfv("RNR").ToString <> String.Empty)
@@ -222,7 +222,7 @@ Public Class DefaultStrategyProvider
                                 dicRoomStkrosVertValues(stkrosvert).Value = vVertStkrOhneRaum
                             Else
                                 pVal = dicRoomStkrosVertValues(stkrosvert)
-                                If Not dicRoomStkrosVertValues(stkrosvert).Value.ToString.Contains(vVertStkrOhneRaum) Then
+                                If Not Split(dicRoomStkrosVertValues(stkrosvert).Value.ToString, " | ").Contains(vVertStkrOhneRaum) Then
                                     dicRoomStkrosVertValues(stkrosvert).Value &= " | " & vVertStkrOhneRaum
                                 End If
                             End If
@@ -238,7 +238,7 @@ Public Class DefaultStrategyProvider
                                 dicRoomVertRangierValue(vertJoinSTROS).Value = vVertRangierRNRs
                             Else
                                 pVal = dicRoomVertRangierValue(vertJoinSTROS)
-                                If Not dicRoomVertRangierValue(vertJoinSTROS).Value.ToString.Contains(vVertRangierRNRs) Then
+                                If Not Split(dicRoomVertRangierValue(vertJoinSTROS).Value.ToString, " | ").Contains(vVertRangierRNRs) Then
                                     dicRoomVertRangierValue(vertJoinSTROS).Value &= " | " & vVertRangierRNRs
                                 End If
                             End If

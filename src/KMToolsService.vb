@@ -91,7 +91,7 @@ Public Class KMToolsService
 
             ' Edit mode and snapping are set only after publishing, and only when the current
             ' document has a graphic view.
-            If XMLDocument.XMLDoc.CurrentXMLDoc.GraphDoc IsNot Nothing Then
+            If XMLDocument.XMLDoc.CurrentXMLDoc?.GraphDoc IsNot Nothing Then
                 ' activate editmode
                 XMLDocument.XMLDoc.CurrentXMLDoc.GraphDoc.GraphEditmode = True
                 ' set snapmode to automatic

@@ -61,9 +61,9 @@ Public Class LayerStrategyProvider
                     ' Like with both sides lowercased gives a case-insensitive wildcard match.
                     ' For a repeated board number the first block wins.
                     If Element.BlockName.ToLower() Like pmName.ToLower() Then
-                        Dim vertTNR As String = CType(Element.AttachedObjects, ISHGraphNode).ThemeFieldValues("VERTEILER_NUMMER")
+                        Dim vertTNR As String = CType(Element.AttachedObjects, ISHGraphNode)?.ThemeFieldValues("VERTEILER_NUMMER")
 
-                        If deliverDict Is Nothing OrElse deliverDict.ContainsKey(vertTNR) Then
+                        If deliverDict Is Nothing OrElse vertTNR Is Nothing OrElse deliverDict.ContainsKey(vertTNR) Then
                             Exit For
                         End If
 
@@ -104,13 +104,14 @@ Public Class LayerStrategyProvider
             End If
         Next
 
-        ' Elements whose ZU_RAUM_ID matches no room are skipped and publish nothing.
+        ' Elements whose ZU_RAUM_ID matches no room, or that have no theme fields, are skipped and
+        ' publish nothing.
         For Each _element As ISHGBase In elements
             'Object initialisieren
             Dim m_props As New Dictionary(Of String, PropertyValue)
 
-            Dim m_elemtypedescr As ISHTypeDescriptor = CType(_element.AttachedObjects, ISHGraphNode).ThemeFieldValues
-            Dim roomId As String = m_elemtypedescr("ZU_RAUM_ID")
+            Dim m_elemtypedescr As ISHTypeDescriptor = CType(_element.AttachedObjects, ISHGraphNode)?.ThemeFieldValues
+            Dim roomId As String = m_elemtypedescr?("ZU_RAUM_ID")
 
             If roomId <> String.Empty AndAlso polylineObjects.ContainsKey(roomId) Then
                 Dim RaumObj As ISHGBase = polylineObjects.Item(roomId)
@@ -206,7 +207,7 @@ Public Class LayerStrategyProvider
                             m_eqProps(verteilerAbgang).Value = RaumNrBez
                         Else
                             tmp = m_eqProps.Item(verteilerAbgang)
-                            If Not m_eqProps(verteilerAbgang).Value.ToString().Contains(RaumNrBez) Then
+                            If Not Split(m_eqProps(verteilerAbgang).Value.ToString(), " | ").Contains(RaumNrBez) Then
                                 m_eqProps(verteilerAbgang).Value &= " | " & RaumNrBez
                             End If
                         End If
@@ -223,7 +224,7 @@ Public Class LayerStrategyProvider
                                 m_stromkreisVert(originalVertNR).Value = RaumNrBez
                             Else
                                 tmp = m_stromkreisVert.Item(originalVertNR)
-                                If Not m_stromkreisVert(originalVertNR).Value.ToString().Contains(RaumNrBez) Then
+                                If Not Split(m_stromkreisVert(originalVertNR).Value.ToString(), " | ").Contains(RaumNrBez) Then
                                     m_stromkreisVert(originalVertNR).Value &= " | " & RaumNrBez
                                 End If
                             End If
@@ -339,6 +340,7 @@ Public Class LayerStrategyProvider
                     If element_acadLayer Like layer.ToLower() Then
                         netz_findByLayer = netz.RaumBlockVertNrAtt
                         m_NetzConfigCache.Add(element_acadLayer, netz)
+                        Exit For
                     End If
                 Next
 

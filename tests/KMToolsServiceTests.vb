@@ -60,6 +60,26 @@ Public Class KMToolsServiceTests
     End Sub
 
     <Fact>
+    Public Sub ConfigOfAnotherTypeStillPublishesThroughTheDefaultStrategy()
+        Dim doc = NewPlan(ownDir:=True)
+        PropertyPublishConfig.SaveConfig(doc, New PropertyPublishConfig With {.SymbSTKNRAtts = {"STKNR"}})
+
+        StartService(doc)
+
+        Dim provider = CType(PlugInManager.Instance.ElementsDataProviders("KMToolsData"), KMPlanTools.KMToolsDataProvider)
+        Assert.IsType(Of DefaultStrategyProvider)(provider.CurrentProvider)
+        Assert.Equal(174, Record("L1")("KM_PGES"))
+    End Sub
+
+    <Fact>
+    Public Sub DocumentChangeWithoutACurrentDocumentIsIgnored()
+        Dim service = StartService(NewPlan())
+        XMLDoc.CurrentXMLDoc = Nothing
+
+        service.XMLDocChanged(Nothing)
+    End Sub
+
+    <Fact>
     Public Sub MoveSetsTheRoomOfTheElementAndPublishesAgain()
         Dim doc = NewPlan()
         StartService(doc)

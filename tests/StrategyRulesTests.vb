@@ -10,6 +10,7 @@ Public Class DefaultStrategyRulesTests
         Lamp(doc, "L1", "3x58W", "")
         Lamp(doc, "L2", "36w", "")
         Lamp(doc, "L3", "viel", "")
+        Lamp(doc, "L4", "10w", "").AttachedObjects = Nothing
         PublishPlan(doc)
         Assert.Equal(174, Record("L1")("KM_PGES"))
         Assert.Equal(36, Record("L2")("KM_PGES"))
@@ -60,13 +61,14 @@ End Class
 
 Public Class LayerStrategyRulesTests
     ''' <summary>
-    ''' A room whose AV and SV boards stand in two attributes, and the board blocks of the plan.
+    ''' A room whose AV and SV boards stand in two attributes, and the board blocks of the plan;
+    ''' a light and a board block have no theme fields.
     ''' </summary>
-    Private Shared Function NewPlan(template As String) As XMLDoc
+    Private Shared Function NewPlan(template As String, ParamArray moreAvLayers() As String) As XMLDoc
         Dim doc = NewDoc(ownDir:=True)
         Dim config As New PropertyPublishConfig With {.ConfigType = "LAYER", .SymbSTKNRAtts = {"STKNR"}, .VerteilerBlockNames = {"UV_*"},
                                                       .VerteilerabgangTemplate = template, .VerteilerabgangSeparator = "."}
-        config.NetzLayer.Add(New NetzLayerConfig With {.Netz = "AV", .Layers = {"E_AV*"}, .RaumBlockVertNrAtt = "AV_VERTNR"})
+        config.NetzLayer.Add(New NetzLayerConfig With {.Netz = "AV", .Layers = {"E_AV*"}.Concat(moreAvLayers).ToArray(), .RaumBlockVertNrAtt = "AV_VERTNR"})
         config.NetzLayer.Add(New NetzLayerConfig With {.Netz = "SV", .Layers = {"E_SV*"}, .RaumBlockVertNrAtt = "SV_VERTNR"})
         PropertyPublishConfig.SaveConfig(doc, config)
         AddRoom(doc, "R1", 0, 0, 10, 10, "RAUM_ID", "R1", "RAUM_TUERSCHILD_NUMMER", "101", "RAUM_BEZEICHNUNG", "Büro",
@@ -77,6 +79,10 @@ Public Class LayerStrategyRulesTests
         Add(Of ISHGIcon)(doc, 223, "AV", "E_AV_Licht", 2, 2, "STKNR", "3.12a", "ZU_RAUM_ID", "R1")
         Add(Of ISHGIcon)(doc, 223, "SV", "E_SV_Licht", 3, 2, "STKNR", "4.1", "ZU_RAUM_ID", "R1")
         Add(Of ISHGIcon)(doc, 223, "SG", "E_AV_Schalter", 4, 2, "STKNR", "(5.1)", "ZU_RAUM_ID", "R1")
+        Add(Of ISHGIcon)(doc, 223, "X1", "E_AV_Licht", 5, 2).AttachedObjects = Nothing
+        Dim emptyBoard = Add(Of ISHGGroupInstance)(doc, 1004, "X2", "E_VERT", 3, 9)
+        emptyBoard.BlockName = "UV_Leer"
+        emptyBoard.AttachedObjects = Nothing
         PublishPlan(doc)
         Return doc
     End Function
@@ -89,6 +95,12 @@ Public Class LayerStrategyRulesTests
         Assert.Equal("<UV1>3.12a", Record("AV")("KMRB_VERT_STKR_JOIN"))
         Assert.Equal("UV2", Record("SV")("KM_VERTNR"))
         Assert.Equal("101 (Büro)", Record("SV")("KMRB_VERT_STKROS_JOIN_RNRS"))
+    End Sub
+
+    <Fact>
+    Public Sub LayerMatchedByTwoPatternsOfOneNetIsPublished()
+        NewPlan("", "E_AV_Licht")
+        Assert.Equal("UV1(RV1)", Record("AV")("KM_VERTNR"))
     End Sub
 
     <Fact>

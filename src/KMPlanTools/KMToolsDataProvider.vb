@@ -100,11 +100,13 @@ Namespace KMPlanTools
                 Dim config As PropertyPublishConfig = PropertyPublishConfig.GetConfig(Doc)
 
                 If config IsNot Nothing Then
-                    ' ConfigType is matched case-insensitively; any other value leaves
-                    ' CurrentProvider as it was set before.
+                    ' ConfigType is matched case-insensitively; any other value runs the default
+                    ' strategy.
                     Select Case config.ConfigType.ToUpper()
                         Case "LAYER"
                             CurrentProvider = New LayerStrategyProvider()
+                        Case Else
+                            CurrentProvider = New DefaultStrategyProvider()
                     End Select
 
                 Else
