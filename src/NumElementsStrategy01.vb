@@ -213,7 +213,9 @@ Public Class NumElementsStrategy01
             End If
 
             'Countänderung ausführen
-            If numElement.Count <> newCount Then
+            ' Only where the element keeps its number: a new or moved number has already opened a
+            ' gap of newCount slots.
+            If numElement.NumberInt = newNumber AndAlso numElement.Count <> newCount Then
                 ' Growing or shrinking a range moves every following number by the difference.
                 ' Example: 03-05 becoming 03-06 shifts the elements above it by 1.
                 Dim countElements As List(Of NumberableElement) = Me.GetUpperLowerElements(list, CInt(numElement.NumberInt), NumElementsStrategy01.DirUp)
@@ -352,7 +354,7 @@ Public Class NumElementsStrategy01
             Dim parts As String() = Right(stknr, NumPlaceCnt * 2 + 1).Split(CChar("-"))
             ' The end must be greater than the start, so "05-05" or "05-03" yields Nothing.
             ' Example: "03-05" gives 3.
-            If Integer.TryParse(parts(0), num1) AndAlso Integer.TryParse(parts(1), num2) AndAlso num2 > num1 Then
+            If parts.Length > 1 AndAlso Integer.TryParse(parts(0), num1) AndAlso Integer.TryParse(parts(1), num2) AndAlso num2 > num1 Then
                 Return num2 - num1 + 1
             End If
         End If
@@ -398,7 +400,8 @@ Public Class NumElementsStrategy01
 
     Public Sub WriteNumberableList(list As List(Of NumberableElement)) Implements INumElementsStrategy.WriteNumberableList
         Try
-            ' Change notifications are suppressed while the attributes are written.
+            ' Change notifications are suppressed while the attributes are written, and turned on
+            ' again after success or failure.
             XMLDoc.CurrentXMLDoc.GraphDoc.DropNotifySubscribers = True
             For Each numElement In list
                 ' Elements marked as not numberable are skipped, so their old attribute values
@@ -419,6 +422,7 @@ Public Class NumElementsStrategy01
 
                 End If
             Next
+            XMLDoc.CurrentXMLDoc.GraphDoc.DropNotifySubscribers = False
         Catch ex As System.Exception
             XMLDoc.CurrentXMLDoc.GraphDoc.DropNotifySubscribers = False
             Throw ex

@@ -319,7 +319,7 @@ Public Class NumElementsViewModel
             Dim lp1, lp2 As PointF
 
             If c1 AndAlso Not c2 Then
-                DrawWire(doc, e.Graphics, penRed, sorted(i + 1).RvElement, p1, lp1, lp2)
+                DrawWire(doc, e.Graphics, penRed, sorted(i).RvElement, p1, lp1, lp2)
                 AnnotateElement(e.Graphics, font, sorted(i), lp2)
 
                 DrawWire(doc, e.Graphics, penRed, p1, p2, lp1, lp2)
@@ -345,6 +345,10 @@ Public Class NumElementsViewModel
         Next
 
         e.Graphics.Transform = matrix
+        penRed.Dispose()
+        penBlack.Dispose()
+        font.Dispose()
+        matrix.Dispose()
 
     End Sub
 
@@ -713,6 +717,8 @@ Public Class NumElementsViewModel
                     CurrentNumber = SelectedStrategy.GetMaxNumber(NumberableList) + 1
                 End If
             Next
+            NumberableListView.Refresh()
+            PlugInManager.Instance.RefreshDWFView()
         End If
     End Sub
 

@@ -33,6 +33,7 @@ Public Class NumElementsStrategyTests
         Assert.Equal(3, m_Strategy.GetRangeCount("UV1/1/A/x/03-05"))
         Assert.Null(m_Strategy.GetRangeCount("UV1/1/A/x/05-05"))
         Assert.Null(m_Strategy.GetRangeCount("UV1/1/A/x/07"))
+        Assert.Null(m_Strategy.GetRangeCount("UV1/12345"))
     End Sub
 
     <Fact>
@@ -69,6 +70,17 @@ Public Class NumElementsStrategyTests
         m_Strategy.UpdateNumberableElement(list(1), list, 2, 3)
         Assert.Equal({"01", "02-04", "05"}, Numbers(list))
         Assert.Equal(3, list(1).Count)
+    End Sub
+
+    <Fact>
+    Public Sub NewNumberWithACountOpensOneGapOnly()
+        Dim list = NewList("01", "02", Nothing)
+        m_Strategy.UpdateNumberableElement(list(2), list, 2, 3)
+        Assert.Equal({"01", "05", "02-04"}, Numbers(list))
+
+        list = NewList("01", "02", "03", "04")
+        m_Strategy.UpdateNumberableElement(list(0), list, 3, 2)
+        Assert.Equal({"03-04", "01", "02", "05"}, Numbers(list))
     End Sub
 
     <Fact>
@@ -141,5 +153,6 @@ Public Class NumElementsStrategyTests
         Assert.Equal("UV1/1/A/y/02", ThemeFields(list(1).Element)("STKNR"))
         Assert.Equal("UV1/1/A/x/01", ThemeFields(start)("STKNR"))
         Assert.Equal("7(3)", ThemeFields(start)("RVCON"))
+        Assert.False(start.Document.DropNotifySubscribers)
     End Sub
 End Class
