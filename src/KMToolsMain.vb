@@ -133,7 +133,7 @@ Public Class KMToolsMain
 
     Private Sub LIGMan_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
         ' Centers the panel, e.g. (1026 - 576) / 2 = 225 for x.
-        panNoDataSource.Location = New Point(CInt(panMain.Width / 2 - panNoDataSource.Width / 2), CInt(tpLiegList.Height / 2 - panNoDataSource.Height / 2))
+        panNoDataSource.Location = New Point(CInt(panMain.Width / 2 - panNoDataSource.Width / 2), CInt(panMain.Height / 2 - panNoDataSource.Height / 2))
         lblNoRights.Location = New Point(CInt(panMain.Width / 2 - lblNoRights.Width / 2), CInt(panMain.Height / 2 - lblNoRights.Height / 2))
     End Sub
 
@@ -147,6 +147,7 @@ Public Class KMToolsMain
     End Function
 
     Public Overrides Function ShutDownPlugIn() As Boolean
+        RemoveHandler XMLProject.ActiveProjectChanged, AddressOf ActiveProjectChanged
         Return True
     End Function
 
@@ -252,12 +253,13 @@ Public Class KMToolsMain
                     For Each row In e.UpdatedData.Rows
                         Try
                             ' The first six characters of rkv_id are the project key for the
-                            ' per-project policy. A shorter id throws in Substring, the inner Try
-                            ' swallows it, and that row is kept.
+                            ' per-project policy. A shorter id, or a failing policy lookup, throws
+                            ' and the row is removed, since its read right can't be confirmed.
                             If Not IsDBNull(row("rkv_id")) AndAlso row("rkv_id") <> String.Empty AndAlso Not LROOESecurityProvider.GetInheritedSecPolicyProjectDependend(ProvidedName, row("rkv_id").ToString().Substring(0, 6)).AllowRead Then
                                 delRows.Add(row)
                             End If
                         Catch ex As Exception
+                            delRows.Add(row)
                         End Try
                     Next
                     ' Rows are collected first and removed afterwards, because removing rows from
@@ -338,6 +340,7 @@ Public Class KMToolsMain
             Next
             MsgBox("Fertig!", MsgBoxStyle.OkOnly)
         Catch ex As Exception
+            ISH.LogHandler.ShowError(GetType(KMToolsMain), "Fehler beim Aufheben des Schreibschutzes." & vbCrLf & ex.Message, ex)
         End Try
     End Sub
 
