@@ -180,39 +180,38 @@ Public Class KMToolsService
 
                 ' Elements without an attached node or theme field values are skipped and get
                 ' no room check.
-                Dim _ISHGraphNode As ISHGraphNode = ishElem.AttachedObjects
-                If _ISHGraphNode IsNot Nothing AndAlso Not _ISHGraphNode.ThemeFieldValColl Is Nothing Then
+                Dim graphNode As ISHGraphNode = ishElem.AttachedObjects
+                If graphNode IsNot Nothing AndAlso Not graphNode.ThemeFieldValColl Is Nothing Then
 
                     Dim insidePoint As ISHPoint = ISHPoint.FromPointF(graphDoc.TransformPoint(ishElem))
 
                     ' Every containing room is collected for republishing, but only the first
                     ' one's RKVId is stored.
-                    Dim _containgRooms As ISHGBase() = (From room As ISHGBase In rooms Select room) _
-                                                        .Where(Function(room As ISHGBase) room.PointInObject(insidePoint)).ToArray()
-                    If _containgRooms IsNot Nothing AndAlso _containgRooms.Count > 0 Then
-                        changedElems.AddRange(_containgRooms)
+                    Dim containingRooms As ISHGBase() = rooms.Where(Function(room) room.PointInObject(insidePoint)).ToArray()
+                    If containingRooms IsNot Nothing AndAlso containingRooms.Count > 0 Then
+                        changedElems.AddRange(containingRooms)
                     End If
 
                     ' The field is written only where the element already carries it.
-                    If _ISHGraphNode.ThemeFieldValColl.AllKeys.Contains(ZU_RAUMID_ATT) Then
-                        Dim _ISHTypeDescriptor As ISHTypeDescriptor = _ISHGraphNode.ThemeFieldValues
+                    If graphNode.ThemeFieldValColl.AllKeys.Contains(ZU_RAUMID_ATT) Then
+                        Dim typeDescriptor As ISHTypeDescriptor = graphNode.ThemeFieldValues
                         Dim prop As System.ComponentModel.PropertyDescriptor
-                        If Not _ISHTypeDescriptor Is Nothing Then
-                            If _containgRooms IsNot Nothing AndAlso _containgRooms.Count > 0 Then
+                        If Not typeDescriptor Is Nothing Then
+                            If containingRooms IsNot Nothing AndAlso containingRooms.Count > 0 Then
                                 ' The property and the lower-case Values entry are both
                                 ' updated so they stay in step. Nothing is written when the id
                                 ' is unchanged.
-                                If _ISHTypeDescriptor.Values(ZU_RAUMID_ATT.ToLower()) <> _containgRooms(0).RKVId Then
-                                    prop = _ISHTypeDescriptor.GetProperty(ZU_RAUMID_ATT)
-                                    prop.SetValue(_ISHTypeDescriptor, _containgRooms(0).RKVId)
-                                    _ISHTypeDescriptor.Values(ZU_RAUMID_ATT.ToLower()) = _containgRooms(0).RKVId
+                                If typeDescriptor.Values(ZU_RAUMID_ATT.ToLower()) <> containingRooms(0).RKVId Then
+                                    prop = typeDescriptor.GetProperty(ZU_RAUMID_ATT)
+                                    prop.SetValue(typeDescriptor, containingRooms(0).RKVId)
+                                    typeDescriptor.Values(ZU_RAUMID_ATT.ToLower()) = containingRooms(0).RKVId
                                 End If
                             Else
                                 ' Outside every room the field is cleared to an empty string,
                                 ' even if it is already empty.
-                                prop = _ISHTypeDescriptor.GetProperty(ZU_RAUMID_ATT)
-                                prop.SetValue(_ISHTypeDescriptor, "")
-                                _ISHTypeDescriptor.Values(ZU_RAUMID_ATT.ToLower()) = ""
+                                prop = typeDescriptor.GetProperty(ZU_RAUMID_ATT)
+                                prop.SetValue(typeDescriptor, "")
+                                typeDescriptor.Values(ZU_RAUMID_ATT.ToLower()) = ""
                             End If
                         End If
                     End If
