@@ -54,17 +54,17 @@ Public Class DefaultStrategyProvider
         Dim dicRnrKmrb As New Dictionary(Of String, List(Of ISHTypeDescriptor))
         ' Blocks with GewerkID 1002 and a non-empty RNR are grouped by RNR, keeping their order,
         ' so duplicates can be flagged later.
-        For Each kvp In (From block As ISHGBase In elements
+        For Each kmrb In (From block As ISHGBase In elements
                          Select tfv = CType(block.AttachedObjects, ISHGraphNode)?.ThemeFieldValues, block
                          Where block.GewerkID = 1002 AndAlso
                                tfv IsNot Nothing AndAlso
                                tfv("RNR").ToString <> String.Empty)
 
-            Dim sRnr As String = kvp.tfv("RNR").ToString
+            Dim sRnr As String = kmrb.tfv("RNR").ToString
 
             If Not dicRnrKmrb.ContainsKey(sRnr) Then dicRnrKmrb.Add(sRnr, New List(Of ISHTypeDescriptor))
 
-            dicRnrKmrb(sRnr).Add(kvp.tfv)
+            dicRnrKmrb(sRnr).Add(kmrb.tfv)
         Next
 
         'Fensterflächen (Elemente) den Räumen zuweisen mit "ZU_RAUM_ID"
@@ -129,18 +129,18 @@ Public Class DefaultStrategyProvider
                         ' 1 × 36 = 36. A failed parse sets the value to 0, so KM_PGES is left out.
                         If pValue <> String.Empty Then
                             pValue = pValue.ToLower()
-                            Dim lHol As Integer = 1
-                            Dim lBr As Integer = 0
+                            Dim lCount As Integer = 1
+                            Dim lWatts As Integer = 0
 
                             If pValue.Contains("x") Then
-                                Integer.TryParse(pValue.Substring(0, pValue.IndexOf("x")), lHol)
-                                Integer.TryParse(pValue.Substring(pValue.IndexOf("x") + 1).TrimEnd("w"c), lBr)
+                                Integer.TryParse(pValue.Substring(0, pValue.IndexOf("x")), lCount)
+                                Integer.TryParse(pValue.Substring(pValue.IndexOf("x") + 1).TrimEnd("w"c), lWatts)
                             Else
-                                Integer.TryParse(pValue.TrimEnd("w"c), lBr)
+                                Integer.TryParse(pValue.TrimEnd("w"c), lWatts)
                             End If
 
-                            If lHol > 0 AndAlso lBr > 0 Then
-                                pVal = New PropertyValue("KM_PGES", lHol * lBr, "Gesamtleistung", "Themenfelder", "", GetType(Integer).FullName)
+                            If lCount > 0 AndAlso lWatts > 0 Then
+                                pVal = New PropertyValue("KM_PGES", lCount * lWatts, "Gesamtleistung", "Themenfelder", "", GetType(Integer).FullName)
                                 dicPVals.Add(pVal.Name, pVal)
                             End If
                         End If
@@ -327,9 +327,9 @@ Public Class DefaultStrategyProvider
     ''' from the block's graph node, and values are read through the descriptor.
     ''' </summary>
     Private Sub PublishEELRBData(tvf As ISHTypeDescriptor, pVals As Dictionary(Of String, PropertyValue))
-        Dim tycas As ISHGraphNode = CType(tvf.CallerClass, ISHGraphNode)
+        Dim graphNode As ISHGraphNode = CType(tvf.CallerClass, ISHGraphNode)
 
-        For Each key As String In tycas.ThemeFieldValColl.Keys
+        For Each key As String In graphNode.ThemeFieldValColl.Keys
             Dim pVal As New PropertyValue("KMRB_" & key,
                                           tvf(key),
                                           key,
@@ -352,23 +352,23 @@ Public Class DefaultStrategyProvider
         For Each KmrbRnr As String In tKMRBDicByRNR.Keys
             If Not tRoomRNRDic.ContainsKey(KmrbRnr) Then
                 For Each tvf As ISHTypeDescriptor In tKMRBDicByRNR(KmrbRnr)
-                    Dim sK As String = BaseElementFromTypeDesc(tvf).Name
+                    Dim elementName As String = BaseElementFromTypeDesc(tvf).Name
 
-                    If Not kmrbInfos.ContainsKey(sK) Then kmrbInfos.Add(sK, New Dictionary(Of String, PropertyValue))
+                    If Not kmrbInfos.ContainsKey(elementName) Then kmrbInfos.Add(elementName, New Dictionary(Of String, PropertyValue))
 
                     pVal = New PropertyValue("KMRB_RoomId_Null", "keine Übereinstimmung gefunden", "Zuordnung", "Elektro Raumblock", "", GetType(String).FullName)
-                    kmrbInfos(sK).Add(pVal.Name, pVal)
+                    kmrbInfos(elementName).Add(pVal.Name, pVal)
                 Next
             End If
 
             If tKMRBDicByRNR(KmrbRnr).Count > 1 Then
                 For Each tvf As ISHTypeDescriptor In tKMRBDicByRNR(KmrbRnr)
-                    Dim sK As String = BaseElementFromTypeDesc(tvf).Name
+                    Dim elementName As String = BaseElementFromTypeDesc(tvf).Name
 
-                    If Not kmrbInfos.ContainsKey(sK) Then kmrbInfos.Add(sK, New Dictionary(Of String, PropertyValue))
+                    If Not kmrbInfos.ContainsKey(elementName) Then kmrbInfos.Add(elementName, New Dictionary(Of String, PropertyValue))
 
                     pVal = New PropertyValue("KMRB_RoomId_Dopp", "mehrfache Übereinstimmung gefunden", "Zuordnung", "Elektro Raumblock", "", GetType(String).FullName)
-                    kmrbInfos(sK).Add(pVal.Name, pVal)
+                    kmrbInfos(elementName).Add(pVal.Name, pVal)
                 Next
             End If
         Next
@@ -404,9 +404,9 @@ Public Class DefaultStrategyProvider
     ''' Returns the graph element that owns the descriptor.
     ''' </summary>
     Private Function BaseElementFromTypeDesc(tydesc As ISHTypeDescriptor) As ISHGBase
-        Dim tyCas As ISHGraphNode = CType(tydesc.CallerClass, ISHGraphNode)
+        Dim graphNode As ISHGraphNode = CType(tydesc.CallerClass, ISHGraphNode)
 
-        Return tyCas.GElement
+        Return graphNode.GElement
     End Function
 
-End Class '===
+End Class
