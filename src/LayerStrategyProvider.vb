@@ -25,27 +25,24 @@ Public Class LayerStrategyProvider
     End Sub
 
     Public Overrides Sub PublishData(ByVal rooms As IEnumerable(Of ISHGBase), ByVal elements As IEnumerable(Of ISHGBase))
-        Dim raumObjects As New Dictionary(Of String, List(Of ISHGBase)) 'Raumpolylines (key: raumId, value: List)
-
         Dim polylineObjects As New Dictionary(Of String, ISHGPolyLine) 'Raumpolylines (key: raumId)
         Dim raumBlockTypeDesc As New Dictionary(Of String, ISHTypeDescriptor)
-        Dim elementObjects As New List(Of ISHGBase) 'Elements which need to be updated (Key RoomId)
-        Dim deliverDict As New Dictionary(Of String, ISHGBase)
+        Dim verteilerBlocks As New Dictionary(Of String, ISHGBase)
         ' Keys are the distinct room attributes that hold a board number; the values are never
         ' used.
-        Dim havings As New Dictionary(Of String, String) 'key: VertNr
-        Dim m_eqProps As New Dictionary(Of String, PropertyValue)
+        Dim vertNrAtts As New Dictionary(Of String, String) 'key: VertNr
+        Dim dicRoomStkrosVertValues As New Dictionary(Of String, PropertyValue)
         ' Per distribution-board outlet: the patch-board numbers seen on it, joined with " |
         ' ".
-        Dim m_rangierVert As New Dictionary(Of String, PropertyValue)
+        Dim dicRoomAbgangRangierValues As New Dictionary(Of String, PropertyValue)
         ' Per original board number: the rooms fed through a patch board, joined with " | ".
-        Dim m_stromkreisVert As New Dictionary(Of String, PropertyValue)
+        Dim dicRoomVertRangierValue As New Dictionary(Of String, PropertyValue)
 
-        'Verteiler-properties die geschrieben werden sollen. --> Initialisierung der Dictionary havings
+        'Verteiler-properties die geschrieben werden sollen. --> Initialisierung der Dictionary vertNrAtts
         m_NetzConfigCache = New Dictionary(Of String, NetzLayerConfig)
         For Each netzConfig As NetzLayerConfig In Config.NetzLayer
-            If Not havings.ContainsKey(netzConfig.RaumBlockVertNrAtt) Then
-                havings.Add(netzConfig.RaumBlockVertNrAtt, Nothing)
+            If Not vertNrAtts.ContainsKey(netzConfig.RaumBlockVertNrAtt) Then
+                vertNrAtts.Add(netzConfig.RaumBlockVertNrAtt, Nothing)
             End If
         Next
 
@@ -63,11 +60,11 @@ Public Class LayerStrategyProvider
                     If Element.BlockName.ToLower() Like pmName.ToLower() Then
                         Dim vertTNR As String = CType(Element.AttachedObjects, ISHGraphNode)?.ThemeFieldValues("VERTEILER_NUMMER")
 
-                        If deliverDict Is Nothing OrElse vertTNR Is Nothing OrElse deliverDict.ContainsKey(vertTNR) Then
+                        If verteilerBlocks Is Nothing OrElse vertTNR Is Nothing OrElse verteilerBlocks.ContainsKey(vertTNR) Then
                             Exit For
                         End If
 
-                        deliverDict.Add(vertTNR, Element)
+                        verteilerBlocks.Add(vertTNR, Element)
                         Exit For
                     End If
                 Next
@@ -87,13 +84,13 @@ Public Class LayerStrategyProvider
                 End If
 
                 'Prüfen ob die lokale Verteilernummer existiert
-                For Each key As String In havings.Keys
+                For Each key As String In vertNrAtts.Keys
                     Dim vertnr As String = raumBlockTypeDesc(room.RKVId)(key)
 
                     ' A room number with no matching board block is reported on the room
-                    ' itself. With no VerteilerBlockNames configured deliverDict stays empty,
+                    ' itself. With no VerteilerBlockNames configured verteilerBlocks stays empty,
                     ' so every non-empty number is reported.
-                    If vertnr <> String.Empty AndAlso Not deliverDict.ContainsKey(vertnr) Then
+                    If vertnr <> String.Empty AndAlso Not verteilerBlocks.ContainsKey(vertnr) Then
                         Dim myprops As New Dictionary(Of String, PropertyValue)
                         Dim rv_notfound As New PropertyValue("KM_VERTNR_NOTFOUND", vertnr, "Verteiler nicht gefunden", CategoryVerteiler, "", ConstStringType)
                         myprops.Add(rv_notfound.Name, rv_notfound)
@@ -106,32 +103,32 @@ Public Class LayerStrategyProvider
 
         ' Elements whose ZU_RAUM_ID matches no room, or that have no theme fields, are skipped and
         ' publish nothing.
-        For Each _element As ISHGBase In elements
+        For Each element As ISHGBase In elements
             'Object initialisieren
-            Dim m_props As New Dictionary(Of String, PropertyValue)
+            Dim props As New Dictionary(Of String, PropertyValue)
 
-            Dim m_elemtypedescr As ISHTypeDescriptor = CType(_element.AttachedObjects, ISHGraphNode)?.ThemeFieldValues
-            Dim roomId As String = m_elemtypedescr?("ZU_RAUM_ID")
+            Dim elemTypeDescr As ISHTypeDescriptor = CType(element.AttachedObjects, ISHGraphNode)?.ThemeFieldValues
+            Dim roomId As String = elemTypeDescr?("ZU_RAUM_ID")
 
             If roomId <> String.Empty AndAlso polylineObjects.ContainsKey(roomId) Then
                 Dim RaumObj As ISHGBase = polylineObjects.Item(roomId)
                 Dim RaumTFV As ISHTypeDescriptor = raumBlockTypeDesc.Item(roomId)
-                Dim vertNr As String = VerteilerNrFromElement(_element, m_elemtypedescr, RaumObj)
+                Dim vertNr As String = VerteilerNrFromElement(element, elemTypeDescr, RaumObj)
 
                 Dim rvId As New PropertyValue("KM_ROOM_RKVID", RaumTFV("raum_id"), "Rkv-Id", CategoryRaumdaten, "", ConstStringType)
-                m_props.Add(rvId.Name, rvId)
+                props.Add(rvId.Name, rvId)
 
                 Dim rvNr As New PropertyValue("KM_ROOM_TSNR", RaumTFV("raum_tuerschild_nummer"), "Raumnummer", CategoryRaumdaten, "", ConstStringType)
-                m_props.Add(rvNr.Name, rvNr)
+                props.Add(rvNr.Name, rvNr)
 
                 Dim rvBez As New PropertyValue("KM_ROOM_BEZ", RaumTFV("raum_bezeichnung"), "Raumbezeichnung", CategoryRaumdaten, "", ConstStringType)
-                m_props.Add(rvBez.Name, rvBez)
+                props.Add(rvBez.Name, rvBez)
 
                 If vertNr <> String.Empty Then
 
                     'Wir machen nur weiter wenn der Verteiler gefunden wurde
-                    If deliverDict.ContainsKey(vertNr) OrElse Config.VerteilerBlockNames Is Nothing OrElse Config.VerteilerBlockNames.Length = 0 Then
-                        Dim currentStromkreisNummer As String = If(Config.GetSTKNR(m_elemtypedescr), "")
+                    If verteilerBlocks.ContainsKey(vertNr) OrElse Config.VerteilerBlockNames Is Nothing OrElse Config.VerteilerBlockNames.Length = 0 Then
+                        Dim currentStromkreisNummer As String = If(Config.GetSTKNR(elemTypeDescr), "")
 
                         'Wenn die Nummer in Klammer steht dann ist es vermutlich der "Switchgroup" und kann verworfen werden.
                         'Wir prüfen ist STKNR ein "SwitchGroup" ist
@@ -155,31 +152,31 @@ Public Class LayerStrategyProvider
 
                         ' Switch groups publish the stripped number, all others the number as
                         ' written, parentheses included.
-                        Dim tmp As New PropertyValue("KM_VERTNR", If(isSwitchGroup, vertNr, originalVertNR), CategoryVerteiler, CategoryVerteiler, "", ConstStringType)
-                        m_props.Add(tmp.Name, tmp)
+                        Dim pVal As New PropertyValue("KM_VERTNR", If(isSwitchGroup, vertNr, originalVertNR), CategoryVerteiler, CategoryVerteiler, "", ConstStringType)
+                        props.Add(pVal.Name, pVal)
 
                         'Das ist für einen Join in Excel als Filter, da beim Join mehr als ein Zeichen nicht genommen werden kann.
                         'Das bedeutet Nummer komplett normal, aber ohne eckige Klammer
-                        Dim currentNrWithoutKlameer As String = If(currentStromkreisNummer.StartsWith("<"), currentStromkreisNummer, "<" & vertNr & ">" & currentStromkreisNummer)
-                        tmp = New PropertyValue("KMRB_VERT_STKR_JOIN", currentNrWithoutKlameer, "Stromkreis/Schaltgruppe", CategoryVerteiler, "", ConstStringType)
-                        m_props.Add(tmp.Name, tmp)
+                        Dim currentNrWithoutKlammer As String = If(currentStromkreisNummer.StartsWith("<"), currentStromkreisNummer, "<" & vertNr & ">" & currentStromkreisNummer)
+                        pVal = New PropertyValue("KMRB_VERT_STKR_JOIN", currentNrWithoutKlammer, "Stromkreis/Schaltgruppe", CategoryVerteiler, "", ConstStringType)
+                        props.Add(pVal.Name, pVal)
 
                         'String zusammenbauen für folgendes Ziel: xls import/export? und Verteilerabgang
                         'Property für einen Join in XLS, um Rangier zu bekommen
                         '--> Wenn das Objekt kein Rangier ist, dann wird das auch nicht geschrieben
-                        tmp = New PropertyValue("KMRB_VERT_RANGIER_JOIN", stromkreisVert, "Rangierverteiler", CategoryVerteiler, "", ConstStringType)
-                        m_props.Add(tmp.Name, tmp)
+                        pVal = New PropertyValue("KMRB_VERT_RANGIER_JOIN", stromkreisVert, "Rangierverteiler", CategoryVerteiler, "", ConstStringType)
+                        props.Add(pVal.Name, pVal)
 
 
                         'Infos kommen aus dem Raum
-                        tmp = New PropertyValue("KM_ROOM_ZUS1", RaumTFV("ZUSATZINFORMATION_1"), "ZUSATZINFORMATION_1", CategoryRaumdaten, "", ConstStringType)
-                        m_props.Add(tmp.Name, tmp)
+                        pVal = New PropertyValue("KM_ROOM_ZUS1", RaumTFV("ZUSATZINFORMATION_1"), "ZUSATZINFORMATION_1", CategoryRaumdaten, "", ConstStringType)
+                        props.Add(pVal.Name, pVal)
 
-                        tmp = New PropertyValue("KM_ROOM_ZUS2", RaumTFV("ZUSATZINFORMATION_2"), "ZUSATZINFORMATION_2", CategoryRaumdaten, "", ConstStringType)
-                        m_props.Add(tmp.Name, tmp)
+                        pVal = New PropertyValue("KM_ROOM_ZUS2", RaumTFV("ZUSATZINFORMATION_2"), "ZUSATZINFORMATION_2", CategoryRaumdaten, "", ConstStringType)
+                        props.Add(pVal.Name, pVal)
 
-                        tmp = New PropertyValue("KM_ROOM_ZUS3", RaumTFV("ZUSATZINFORMATION_3"), "ZUSATZINFORMATION_3", CategoryRaumdaten, "", ConstStringType)
-                        m_props.Add(tmp.Name, tmp)
+                        pVal = New PropertyValue("KM_ROOM_ZUS3", RaumTFV("ZUSATZINFORMATION_3"), "ZUSATZINFORMATION_3", CategoryRaumdaten, "", ConstStringType)
+                        props.Add(pVal.Name, pVal)
 
                         'Nach Verteilerabgang Push
                         Dim verteilerAbgang As String = Nothing
@@ -191,79 +188,79 @@ Public Class LayerStrategyProvider
                             verteilerAbgang = vertNr & GetSTKROhneGruppe(currentStromkreisNummer)
                         End If
 
-                        tmp = New PropertyValue("KMRB_VERT_STKROS_JOIN", verteilerAbgang, "Verteilerabgang", CategoryVerteiler, "", ConstStringType)
+                        pVal = New PropertyValue("KMRB_VERT_STKROS_JOIN", verteilerAbgang, "Verteilerabgang", CategoryVerteiler, "", ConstStringType)
 
-                        m_props.Add(tmp.Name, tmp)
+                        props.Add(pVal.Name, pVal)
 
                         ' E.g. "101 (Office)"; this is the text collected per outlet and per
                         ' board.
-                        Dim RaumNrBez As Object = (RaumTFV("raum_tuerschild_nummer")).ToString() & " (" & RaumTFV("raum_bezeichnung") & ")"
+                        Dim RaumNrBez As String = RaumTFV("raum_tuerschild_nummer").ToString() & " (" & RaumTFV("raum_bezeichnung") & ")"
 
                         'Dictionary bauen
-                        If Not m_eqProps.ContainsKey(verteilerAbgang) Then
-                            tmp = New PropertyValue("KMRB_VERT_STKROS_JOIN_RNRS", "", "Verteilerabgang Räume", CategoryVerteiler, "", ConstStringType)
+                        If Not dicRoomStkrosVertValues.ContainsKey(verteilerAbgang) Then
+                            pVal = New PropertyValue("KMRB_VERT_STKROS_JOIN_RNRS", "", "Verteilerabgang Räume", CategoryVerteiler, "", ConstStringType)
 
-                            m_eqProps.Add(verteilerAbgang, tmp)
-                            m_eqProps(verteilerAbgang).Value = RaumNrBez
+                            dicRoomStkrosVertValues.Add(verteilerAbgang, pVal)
+                            dicRoomStkrosVertValues(verteilerAbgang).Value = RaumNrBez
                         Else
-                            tmp = m_eqProps.Item(verteilerAbgang)
-                            If Not Split(m_eqProps(verteilerAbgang).Value.ToString(), " | ").Contains(RaumNrBez) Then
-                                m_eqProps(verteilerAbgang).Value &= " | " & RaumNrBez
+                            pVal = dicRoomStkrosVertValues.Item(verteilerAbgang)
+                            If Not Split(dicRoomStkrosVertValues(verteilerAbgang).Value.ToString(), " | ").Contains(RaumNrBez) Then
+                                dicRoomStkrosVertValues(verteilerAbgang).Value &= " | " & RaumNrBez
                             End If
                         End If
 
-                        m_props.Add(tmp.Name, tmp)
+                        props.Add(pVal.Name, pVal)
 
                         'Dictionary auf Anforderung für Verteilerabgang Rangierverteiler 
                         'Nur wenn es wirklich ein Rangierverteiler hat.
                         If Not isSwitchGroup Then
-                            If Not m_stromkreisVert.ContainsKey(originalVertNR) Then
-                                tmp = New PropertyValue("KMRB_VERT_RANGIER_JOIN_RNRS", "", "Rangierverteiler Räume", CategoryVerteiler, "", ConstStringType)
+                            If Not dicRoomVertRangierValue.ContainsKey(originalVertNR) Then
+                                pVal = New PropertyValue("KMRB_VERT_RANGIER_JOIN_RNRS", "", "Rangierverteiler Räume", CategoryVerteiler, "", ConstStringType)
 
-                                m_stromkreisVert.Add(originalVertNR, tmp)
-                                m_stromkreisVert(originalVertNR).Value = RaumNrBez
+                                dicRoomVertRangierValue.Add(originalVertNR, pVal)
+                                dicRoomVertRangierValue(originalVertNR).Value = RaumNrBez
                             Else
-                                tmp = m_stromkreisVert.Item(originalVertNR)
-                                If Not Split(m_stromkreisVert(originalVertNR).Value.ToString(), " | ").Contains(RaumNrBez) Then
-                                    m_stromkreisVert(originalVertNR).Value &= " | " & RaumNrBez
+                                pVal = dicRoomVertRangierValue.Item(originalVertNR)
+                                If Not Split(dicRoomVertRangierValue(originalVertNR).Value.ToString(), " | ").Contains(RaumNrBez) Then
+                                    dicRoomVertRangierValue(originalVertNR).Value &= " | " & RaumNrBez
                                 End If
                             End If
                         End If
 
                         ' Without a patch-board part the list stored for this board number is
                         ' cleared.
-                        If stromkreisVert = "" AndAlso m_stromkreisVert.ContainsKey(originalVertNR) Then
-                            m_stromkreisVert(originalVertNR).Value = ""
+                        If stromkreisVert = "" AndAlso dicRoomVertRangierValue.ContainsKey(originalVertNR) Then
+                            dicRoomVertRangierValue(originalVertNR).Value = ""
                         End If
 
-                        ' If the block above did not run, tmp still holds the outlet property
+                        ' If the block above did not run, pVal still holds the outlet property
                         ' already added, so a plain Add would fail on the duplicate name.
-                        If Not m_props.ContainsKey(tmp.Name) Then
-                            m_props.Add(tmp.Name, tmp)
+                        If Not props.ContainsKey(pVal.Name) Then
+                            props.Add(pVal.Name, pVal)
                         End If
 
                         ' Contains("") is always true, so an empty patch-board number is never
                         ' appended to an existing entry.
-                        If Not m_rangierVert.ContainsKey(verteilerAbgang) Then
-                            tmp = New PropertyValue("KMRB_VERT_ABGAGRANGIER_JOIN_RNRS", "", "Verteilerabgang Rangierverteiler", CategoryVerteiler, "", ConstStringType)
+                        If Not dicRoomAbgangRangierValues.ContainsKey(verteilerAbgang) Then
+                            pVal = New PropertyValue("KMRB_VERT_ABGAGRANGIER_JOIN_RNRS", "", "Verteilerabgang Rangierverteiler", CategoryVerteiler, "", ConstStringType)
 
-                            m_rangierVert.Add(verteilerAbgang, tmp)
-                            m_rangierVert(verteilerAbgang).Value = stromkreisVert
+                            dicRoomAbgangRangierValues.Add(verteilerAbgang, pVal)
+                            dicRoomAbgangRangierValues(verteilerAbgang).Value = stromkreisVert
                         Else
-                            tmp = m_rangierVert.Item(verteilerAbgang)
-                            If Not m_rangierVert(verteilerAbgang).Value.ToString().Contains(stromkreisVert) Then
-                                m_rangierVert(verteilerAbgang).Value &= " | " & stromkreisVert
+                            pVal = dicRoomAbgangRangierValues.Item(verteilerAbgang)
+                            If Not dicRoomAbgangRangierValues(verteilerAbgang).Value.ToString().Contains(stromkreisVert) Then
+                                dicRoomAbgangRangierValues(verteilerAbgang).Value &= " | " & stromkreisVert
                             End If
                         End If
 
-                        m_props.Add(tmp.Name, tmp)
+                        props.Add(pVal.Name, pVal)
 
                     End If
 
                 End If
 
                 'Das PropertyObjekt an PublishInformation übergeben
-                PMan.PublishInformation("GarlaRen.LROOEDataCollector", SourcePlugIn, _element.Name, m_props)
+                PMan.PublishInformation("GarlaRen.LROOEDataCollector", SourcePlugIn, element.Name, props)
 
             End If
 
@@ -354,7 +351,7 @@ Public Class LayerStrategyProvider
         ' With no matching layer the function returns Nothing, which callers treat the same as
         ' an empty number.
         If netz_findByLayer <> String.Empty Then
-            pmVbn = CType(CType(room, ISHGBase).AttachedObjects, ISHGraphNode).ThemeFieldValues(netz_findByLayer)
+            pmVbn = CType(room.AttachedObjects, ISHGraphNode).ThemeFieldValues(netz_findByLayer)
         Else
             pmVbn = Nothing
         End If
