@@ -117,9 +117,9 @@ Public Class NumElementsStrategy01
                                     For Each elemLayer In elemLayerCfg.Layers
                                         If elem.AcadLayer.ToLower Like elemLayer.ToLower Then
                                             Dim elemTypeDescriptor As ISHTypeDescriptor = DirectCast(elem.AttachedObjects, ISHGraphNode).ThemeFieldValues
-                                            For Each blocknr In Me.Config.SymbSTKNRAtts
-                                                Dim blockSTBKNR As String = CStr(elemTypeDescriptor(blocknr))
-                                                If blockSTBKNR <> String.Empty AndAlso blockSTBKNR.EndsWith(String.Format("({0})", stkVz)) AndAlso blockSTBKNR.StartsWith(stkBez) Then
+                                            For Each stkNrAtt In Me.Config.SymbSTKNRAtts
+                                                Dim blockSTKNR As String = CStr(elemTypeDescriptor(stkNrAtt))
+                                                If blockSTKNR <> String.Empty AndAlso blockSTKNR.EndsWith(String.Format("({0})", stkVz)) AndAlso blockSTKNR.StartsWith(stkBez) Then
                                                     Return elem
                                                 End If
                                             Next
@@ -148,7 +148,7 @@ Public Class NumElementsStrategy01
         Return roomDic
     End Function
 
-    Private Function CreateNumberableElement(base As ISHGBase, room As ISHGBase, stkNr As String)
+    Private Function CreateNumberableElement(base As ISHGBase, room As ISHGBase, stkNr As String) As NumberableElement
         Dim element As New NumberableElement With {.Element = base,
                                                    .StkNr = stkNr}
         ' Number, text and count are all derived from the STK number. Count stays Nothing for
@@ -271,9 +271,9 @@ Public Class NumElementsStrategy01
         Dim elemList As List(Of NumberableElement) = Me.GetUpperLowerElements(list, CInt(numElement.NumberInt), searchDirection)
         elemList.Remove(numElement)
         If elemList.Count > 0 Then
-            Dim elem As NumberableElement = elemList(If(searchDirection = 1, 0, elemList.Count - 1))
+            Dim elem As NumberableElement = elemList(If(searchDirection = NumElementsStrategy01.DirUp, 0, elemList.Count - 1))
             If elem.IsRange Then
-                If searchDirection = 1 Then
+                If searchDirection = NumElementsStrategy01.DirUp Then
                     ' Moving up lands behind the neighbour's range. Example: newNumber 5 and a
                     ' neighbour range of count 3 give 7.
                     Return newNumber + elem.Count - 1

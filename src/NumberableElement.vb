@@ -140,7 +140,6 @@ Public Class NumberableElement
         End Get
     End Property
 
-    Private m_IsRange As Boolean
     Public ReadOnly Property IsRange As Boolean
         Get
             ' A Count of Nothing makes the comparison Nothing, which If treats as False, so an
