@@ -144,7 +144,7 @@ Public Class NumElementsViewModel
         Set(value As NumberableElement)
             m_SelectedNumberableItem = value
             OnPropertyChanged("SelectedNumberableItem")
-            CommandConnectToRV.RaiseCanExecuteChanged()
+            CommandConnectToRv.RaiseCanExecuteChanged()
             RaiseCommandExecuteChanged()
         End Set
     End Property
@@ -158,7 +158,7 @@ Public Class NumElementsViewModel
         Set(value As List(Of NumberableElement))
             m_SelectedNumberableItems = value
             OnPropertyChanged("SelectedNumberableItems")
-            CommandConnectToRV.RaiseCanExecuteChanged()
+            CommandConnectToRv.RaiseCanExecuteChanged()
             RaiseCommandExecuteChanged()
         End Set
     End Property
@@ -269,8 +269,8 @@ Public Class NumElementsViewModel
         Dim cSorted = MediaColorToDrawingColor(m_ExtDrawColorSorted)
         Dim cUnSorted = MediaColorToDrawingColor(m_ExtDrawColorUnSorted)
 
-        Dim penRed = New Pen(cSorted, 3)
-        Dim penBlack = New Pen(cUnSorted, 3)
+        Dim penSorted = New Pen(cSorted, 3)
+        Dim penUnSorted = New Pen(cUnSorted, 3)
 
         Dim font = New Font("Arial", 14)
 
@@ -280,20 +280,19 @@ Public Class NumElementsViewModel
         e.Graphics.ResetTransform()
 
         For i = 0 To unsorted.Count - 1
-            HighlightElement(e.Graphics, doc, penBlack, unsorted(i).Element)
+            HighlightElement(e.Graphics, doc, penUnSorted, unsorted(i).Element)
         Next
 
         ' The pair loop below does not run for a single numbered element, so that case is drawn
         ' here.
         If sorted.Count = 1 Then
-            HighlightElement(e.Graphics, doc, penRed, sorted(0).Element)
+            HighlightElement(e.Graphics, doc, penSorted, sorted(0).Element)
             Dim element As ISHGGroupInstance = sorted(0).Element
-            Dim sConnectedToRV = IsConnectedToRv(sorted(0))
             AnnotateElement(e.Graphics, font, sorted(0), doc.TransformPointWithRotation(element))
 
             If IsConnectedToRv(sorted(0)) Then
                 Dim lp1, lp2 As PointF
-                DrawWire(doc, e.Graphics, penRed, sorted(0).RvElement, element, lp1, lp2)
+                DrawWire(doc, e.Graphics, penSorted, sorted(0).RvElement, element, lp1, lp2)
             End If
         End If
 
@@ -312,41 +311,41 @@ Public Class NumElementsViewModel
             ' The first element is only highlighted and labelled here when it has no rack wire.
             ' Otherwise DrawWire draws its ellipse.
             If Not c1 AndAlso i = 0 Then
-                HighlightElement(e.Graphics, doc, penRed, sorted(0).Element)
+                HighlightElement(e.Graphics, doc, penSorted, sorted(0).Element)
                 AnnotateElement(e.Graphics, font, sorted(i), doc.TransformPointWithRotation(p1))
             End If
 
             Dim lp1, lp2 As PointF
 
             If c1 AndAlso Not c2 Then
-                DrawWire(doc, e.Graphics, penRed, sorted(i).RvElement, p1, lp1, lp2)
+                DrawWire(doc, e.Graphics, penSorted, sorted(i).RvElement, p1, lp1, lp2)
                 AnnotateElement(e.Graphics, font, sorted(i), lp2)
 
-                DrawWire(doc, e.Graphics, penRed, p1, p2, lp1, lp2)
+                DrawWire(doc, e.Graphics, penSorted, p1, p2, lp1, lp2)
                 AnnotateElement(e.Graphics, font, sorted(i + 1), lp2)
 
             ElseIf Not c1 AndAlso Not c2 Then
-                DrawWire(doc, e.Graphics, penRed, p1, p2, lp1, lp2)
+                DrawWire(doc, e.Graphics, penSorted, p1, p2, lp1, lp2)
                 AnnotateElement(e.Graphics, font, sorted(i), lp1)
                 AnnotateElement(e.Graphics, font, sorted(i + 1), lp2)
 
             ElseIf c1 AndAlso c2 Then
-                DrawWire(doc, e.Graphics, penRed, e1.RvElement, p1, lp1, lp2)
+                DrawWire(doc, e.Graphics, penSorted, e1.RvElement, p1, lp1, lp2)
                 AnnotateElement(e.Graphics, font, sorted(i), lp2)
 
-                DrawWire(doc, e.Graphics, penRed, e2.RvElement, p2, lp1, lp2)
+                DrawWire(doc, e.Graphics, penSorted, e2.RvElement, p2, lp1, lp2)
                 AnnotateElement(e.Graphics, font, sorted(i + 1), lp2)
 
             ElseIf Not c1 AndAlso c2 Then
-                DrawWire(doc, e.Graphics, penRed, e2.RvElement, p2, lp1, lp2)
+                DrawWire(doc, e.Graphics, penSorted, e2.RvElement, p2, lp1, lp2)
                 AnnotateElement(e.Graphics, font, sorted(i + 1), lp2)
 
             End If
         Next
 
         e.Graphics.Transform = matrix
-        penRed.Dispose()
-        penBlack.Dispose()
+        penSorted.Dispose()
+        penUnSorted.Dispose()
         font.Dispose()
         matrix.Dispose()
 
@@ -813,7 +812,7 @@ Public Class NumElementsViewModel
         CommandAbortNumbering.RaiseCanExecuteChanged()
         CommandGoToElement.RaiseCanExecuteChanged()
         CommandSetElementCount.RaiseCanExecuteChanged()
-        CommandConnectToRV.RaiseCanExecuteChanged()
+        CommandConnectToRv.RaiseCanExecuteChanged()
         CommandSaveConfig.RaiseCanExecuteChanged()
         CommandResetNumber.RaiseCanExecuteChanged()
     End Sub
