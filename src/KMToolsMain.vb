@@ -39,7 +39,7 @@ Public Class KMToolsMain
     ''' </summary>
     Private m_ReportWindows As New Dictionary(Of Guid, ISH.BLL.LROOE.FReports)
 
-    Public Sub LIGMan_OnLoad(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+    Public Sub KMToolsMain_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         InitializeControlState()
         AddHandler CType(Me, IPlugIn).ContainerForm.FormClosing, AddressOf ContainerFormClosing
         AddHandler XMLProject.ActiveProjectChanged, AddressOf ActiveProjectChanged
@@ -131,7 +131,7 @@ Public Class KMToolsMain
         CType(m_NumElements.DataContext, NumElementsViewModel).ExternalDraw(e)
     End Sub
 
-    Private Sub LIGMan_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
+    Private Sub KMToolsMain_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
         ' Centers the panel, e.g. (1026 - 576) / 2 = 225 for x.
         panNoDataSource.Location = New Point(CInt(panMain.Width / 2 - panNoDataSource.Width / 2), CInt(panMain.Height / 2 - panNoDataSource.Height / 2))
         lblNoRights.Location = New Point(CInt(panMain.Width / 2 - lblNoRights.Width / 2), CInt(panMain.Height / 2 - lblNoRights.Height / 2))
@@ -318,7 +318,7 @@ Public Class KMToolsMain
             If rows IsNot Nothing AndAlso rows.Length > 0 Then
                 ' Every object whose block name matches must be an ISHGIcon. The cast throws
                 ' otherwise, and this handler has no Try.
-                Dim icon As ISHGIcon = CType(CObj(obj), ISHGIcon)
+                Dim icon As ISHGIcon = CType(obj, ISHGIcon)
                 ' Table values are divided by 100, e.g. "25,0000" gives 0.25. CDbl uses the
                 ' current culture, so the comma decimals read correctly only where comma is the
                 ' decimal separator.
@@ -358,13 +358,13 @@ Public Class KMToolsMain
                 groups = From base As ISHGBase In doc.GraphObjects Select base Where TypeOf base Is ISHGGroupInstance
                 rooms = From base As ISHGBase In doc.GraphObjects Select base Where base.GewerkID = 49
                 For Each grp As ISHGBase In groups
-                    Dim pt As ISH.ISHGeometrics.ISHPoint = ISH.ISHGeometrics.ISHPoint.FromPointF(doc.TransformPoint(CType(grp, ISH.ISHGeometrics.ISHPoint)))
+                    Dim pt As ISH.ISHGeometrics.ISHPoint = ISH.ISHGeometrics.ISHPoint.FromPointF(doc.TransformPoint(grp))
                     ' A fitting takes its number from the first room whose outline contains its
                     ' transformed insertion point. Overlapping rooms beyond the first are ignored.
                     Dim found As IEnumerable(Of ISHGBase) = From room In rooms Select room Where room.PointInObject(pt)
                     If found.Count() > 0 Then
-                        Dim destValues As ISHTypeDescriptor = CType(CObj(grp.AttachedObjects), ISHGraphNode).ThemeFieldValues
-                        Dim srcValues As ISH.ISHCollections.ISHStringDictonary = CType(CObj(found.ElementAtOrDefault(0).AttachedObjects), ISHGraphNode).ThemeFieldValColl
+                        Dim destValues As ISHTypeDescriptor = CType(grp.AttachedObjects, ISHGraphNode).ThemeFieldValues
+                        Dim srcValues As ISH.ISHCollections.ISHStringDictonary = CType(found.ElementAtOrDefault(0).AttachedObjects, ISHGraphNode).ThemeFieldValColl
                         For Each attrib As String In attribs
                             If destValues.Values.ContainsKey(attrib) Then
                                 Dim oldValue As String = CStr(destValues.Values(attrib))
